@@ -1,5 +1,3 @@
-Imports Xunit
-
 ''' <summary>
 ''' Starts the built EposServer.exe under Mono on the display that DISPLAY names, as the user
 ''' starts it, and looks at its windows with xwininfo.

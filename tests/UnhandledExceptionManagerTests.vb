@@ -1,10 +1,8 @@
-Imports Xunit
-
 Public Class UnhandledExceptionManagerTests
 
 	<Fact>
 	Public Sub ExceptionOnTheUIThreadIsReportedAndTheLoopGoesOn()
-		Dim szReportCaption As String = Nothing
+		Dim bReported As Boolean = False
 		Dim bLoopWentOn As Boolean = False
 		Dim objThread As New Threading.Thread(
 			Sub()
@@ -27,12 +25,12 @@ Public Class UnhandledExceptionManagerTests
 					Sub()
 						For Each objOpen As Form In Application.OpenForms
 							If objOpen IsNot objForm Then
-								szReportCaption = objOpen.Text
+								bReported = True
 								objOpen.Close()
 								Return
 							End If
 						Next
-						If szReportCaption IsNot Nothing Then
+						If bReported Then
 							bLoopWentOn = True
 							objForm.Close()
 						End If
@@ -41,9 +39,11 @@ Public Class UnhandledExceptionManagerTests
 				Application.Run(objForm)
 			End Sub)
 		objThread.SetApartmentState(Threading.ApartmentState.STA)
+		' A loop that never ends doesn't keep the test host alive.
+		objThread.IsBackground = True
 		objThread.Start()
 		Assert.True(objThread.Join(30000), "the message loop did not end")
-		Assert.NotNull(szReportCaption)
+		Assert.True(bReported)
 		Assert.True(bLoopWentOn)
 	End Sub
 
