@@ -138,7 +138,7 @@ Public Class cCommandLineArgs
 						If arrParts.Length > 1 Then
 							Try
 								For iIndex As Integer = 1 To arrParts.Length - 1
-									szArgData &= arrParts(iIndex).ToUpper() & " "
+									szArgData &= arrParts(iIndex) & " "
 								Next
 							Catch exp As Exception
 							End Try

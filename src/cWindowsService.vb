@@ -439,8 +439,9 @@ Public Class cWindowsService
                         bError = True
                     End Try
 
-                    If Not bError Then
-                        ' Without waiting, True only means the start request did not throw.
+                    If Not bError OrElse service.Status = ServiceProcess.ServiceControllerStatus.StartPending Then
+                        ' Without waiting, True only means the start request did not throw or the
+                        ' service was already starting.
                         If bWaitForStart = True Then
                             nTries = 0
                             ' Wait for start
@@ -513,7 +514,7 @@ Public Class cWindowsService
                         If bWaitForStop Then
                             nTries = 0
                             ' Wait for stop
-                            While (service.Status = ServiceProcess.ServiceControllerStatus.Running)
+                            While (service.Status <> ServiceProcess.ServiceControllerStatus.Stopped)
                                 System.Threading.Thread.Sleep(LOOP_INTERVAL)
                                 nTries += 1
                                 If nTries > MAX_RETRIES Then
