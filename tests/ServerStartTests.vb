@@ -35,10 +35,6 @@ Public Class ServerStartTests
 		Return True
 	End Function
 
-	Private Shared Function ServerWindowOpen() As Boolean
-		Return Not WindowSize("-name ""Epos Server""").IsEmpty
-	End Function
-
 	Private Shared Sub Kill(ByVal objProcess As Process)
 		If Not objProcess.HasExited Then
 			objProcess.Kill()
@@ -46,23 +42,12 @@ Public Class ServerStartTests
 		objProcess.WaitForExit()
 	End Sub
 
-	<Fact>
-	Public Sub StartedServerOpensItsWindowAndKeepsRunning()
-		Dim objServer As Process = StartServer(String.Empty)
-		Try
-			Assert.True(WaitFor(AddressOf ServerWindowOpen), "no Epos Server window")
-			Threading.Thread.Sleep(3000)
-			Assert.False(objServer.HasExited)
-		Finally
-			Kill(objServer)
-		End Try
-	End Sub
-
+	' Also the test of a plain start: the first server opens its window and keeps running.
 	<Fact>
 	Public Sub SecondStartExitsAtOnceWhileTheFirstRuns()
 		Dim objFirst As Process = StartServer(String.Empty)
 		Try
-			Assert.True(WaitFor(AddressOf ServerWindowOpen), "no Epos Server window")
+			Assert.True(WaitFor(Function() Not WindowSize("-name ""Epos Server""").IsEmpty), "no Epos Server window")
 			Dim objSecond As Process = StartServer(String.Empty)
 			Try
 				Assert.True(objSecond.WaitForExit(10000), "the second start did not exit")
