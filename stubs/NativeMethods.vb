@@ -15,6 +15,19 @@ Namespace Global.EposDatabase
 		Private Shared Function XCloseDisplay(ByVal hDisplay As IntPtr) As Integer
 		End Function
 
+		' Xlib's own handler ends the program on any error. A window that closes during the walk
+		' gives BadWindow, and the walk only needs to pass over that window.
+		Private Delegate Function XErrorHandler(ByVal hDisplay As IntPtr, ByVal pErrorEvent As IntPtr) As Integer
+		Private Shared ReadOnly m_fnIgnoreError As XErrorHandler = Function(hDisplay, pErrorEvent) 0
+
+		<Runtime.InteropServices.DllImport(LIBX11)>
+		Private Shared Function XSetErrorHandler(ByVal fnHandler As XErrorHandler) As IntPtr
+		End Function
+
+		<Runtime.InteropServices.DllImport(LIBX11)>
+		Private Shared Function XSetErrorHandler(ByVal pHandler As IntPtr) As IntPtr
+		End Function
+
 		<Runtime.InteropServices.DllImport(LIBX11)>
 		Private Shared Function XDefaultRootWindow(ByVal hDisplay As IntPtr) As IntPtr
 		End Function
@@ -41,10 +54,12 @@ Namespace Global.EposDatabase
 			If hDisplay = IntPtr.Zero Then
 				Return IntPtr.Zero
 			End If
+			Dim pPreviousHandler As IntPtr = XSetErrorHandler(m_fnIgnoreError)
 			Try
 				Return FindNamedWindow(hDisplay, XDefaultRootWindow(hDisplay), lpWindowName)
 			Finally
 				XCloseDisplay(hDisplay)
+				XSetErrorHandler(pPreviousHandler)
 			End Try
 		End Function
 
